@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" Debug="true" ViewStateEncryptionMode="Always" Inherits="admin_securitygroups_addadsg" CodeFile="addadsg.aspx.vb" %>
+<%@ Page Language="VB" AutoEventWireup="false" Debug="true" ViewStateEncryptionMode="Always" Inherits="admin_securitygroups_addadsg" CodeBehind="addadsg.aspx.vb" %>
 <%@ Register TagPrefix="telerik" Namespace="Telerik.Web.UI" Assembly="Telerik.Web.UI" %>
 
 <!DOCTYPE html>
