@@ -153,7 +153,7 @@ Partial Class admin_securitygroups_addadsg
             ADDomainNetBIOS = ADDomainComboBox.SelectedItem.Text
 
             Dim entry As New DirectoryEntry
-            entry = New DirectoryEntry("LDAP://" & ADDomainNetBIOS, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString(), AuthenticationTypes.Secure)
+            entry = New DirectoryEntry("LDAP://" & ADDomainNetBIOS & strLDAPObject, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString(), AuthenticationTypes.Secure)
 
             Dim src As New DirectorySearcher(entry)
             ' A non-zero PageSize turns on paged results. Groups beyond the server's per-page
