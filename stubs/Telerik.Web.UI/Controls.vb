@@ -180,7 +180,7 @@ Namespace Telerik.Web.UI
             MyBase.OnPreRender(e)
             ' Without a choice the browser posts nothing, and the selection must still be cleared.
             Page.RegisterRequiresPostBack(Me)
-            ScriptManager.RegisterStartupScript(Me, GetType(RadListControl(Of T)), ClientID, "(function (s) { $create(Sys.Component, { id: s.id }).get_selectedItem = function () { var o = s.options[s.selectedIndex]; return o ? { get_text: function () { return o.text; }, get_value: function () { return o.value; } } : null; }; })($get('" & ClientID & "'));", True)
+            ScriptManager.RegisterStartupScript(Me, GetType(RadListControl(Of T)), ClientID, "(function (s) { var c = new Sys.Component(); c.set_id(s.id); Sys.Application.addComponent(c); c.get_selectedItem = function () { var o = s.options[s.selectedIndex]; return o ? { get_text: function () { return o.text; }, get_value: function () { return o.value; } } : null; }; })($get('" & ClientID & "'));", True)
         End Sub
 
         Protected Overrides Sub AddAttributesToRender(ByVal writer As HtmlTextWriter)
