@@ -38,10 +38,6 @@ Public Class OleDbCommand
         Return Command.ExecuteNonQuery()
     End Function
 
-    Public Function ExecuteScalar() As Object
-        Return Command.ExecuteScalar()
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
         Command.Dispose()
     End Sub
