@@ -85,15 +85,16 @@ End Class
 
 Public Module Database
     Private ReadOnly Root As String = IO.Path.GetFullPath(IO.Path.Combine(IO.Path.GetDirectoryName(GetType(Database).Assembly.Location), "..", ".."))
+    Private ReadOnly DatabaseFile As String = IO.Path.Combine(Root, "src", "App_Data", "app.db")
 
     ''' <summary>A new database from the schema and the seed, as ./run makes it.</summary>
     Public Sub Reset()
-        IO.File.Delete(IO.Path.Combine(Root, "src", "App_Data", "app.db"))
+        IO.File.Delete(DatabaseFile)
         Execute(IO.File.ReadAllText(IO.Path.Combine(Root, "src", "App_Data", "schema.sql")) & IO.File.ReadAllText(IO.Path.Combine(Root, "stubs", "seed.sql")))
     End Sub
 
     Private Function Connect() As SqliteConnection
-        Dim connection As New SqliteConnection("Data Source=" & IO.Path.Combine(Root, "src", "App_Data", "app.db"))
+        Dim connection As New SqliteConnection("Data Source=" & DatabaseFile)
         connection.Open()
         Return connection
     End Function

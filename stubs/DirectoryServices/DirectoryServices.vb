@@ -137,17 +137,22 @@ Namespace System.DirectoryServices
         Inherits List(Of SearchResult)
     End Class
 
+    ''' <summary>The entry found, read once: its properties are those of GetDirectoryEntry().</summary>
     Public Class SearchResult
-        Private ReadOnly entry As LdapEntry
-        Public ReadOnly Property Properties As PropertyCollection
+        Private ReadOnly entry As DirectoryEntry
 
         Friend Sub New(ByVal entry As LdapEntry)
-            Me.entry = entry
-            Properties = New PropertyCollection(entry)
+            Me.entry = New DirectoryEntry(entry)
         End Sub
 
+        Public ReadOnly Property Properties As PropertyCollection
+            Get
+                Return entry.Properties
+            End Get
+        End Property
+
         Public Function GetDirectoryEntry() As DirectoryEntry
-            Return New DirectoryEntry(entry)
+            Return entry
         End Function
     End Class
 
