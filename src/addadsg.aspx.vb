@@ -462,9 +462,8 @@ Partial Class admin_securitygroups_addadsg
                         End If
                     End If
                 Else
-                    ' Same cycle guard as in CountNumberOfRequiredLicenses. This table lives for
-                    ' the whole request, so its entries carry over between the groups imported in
-                    ' one save.
+                    ' Same cycle guard as in CountNumberOfRequiredLicenses. SaveSecurityGroup
+                    ' empties this table before each group it imports.
                     SecurityGroupProcessed.Rows.Add(ObjectSID)
 
 
@@ -579,8 +578,11 @@ Partial Class admin_securitygroups_addadsg
             End If
 
             ' CountNumberOfRequiredLicenses only adds to this total, so it must start at 0 for
-            ' each group.
+            ' each group. The cycle guards start empty for each group too, so a nested group that an
+            ' earlier group also holds is followed again for this one.
             Session("TotalNumberOfAccountsToAdd") = 0
+            SecurityGroupLicenseCountDataTable.Rows.Clear()
+            SecurityGroupProcessed.Rows.Clear()
             Session("SecurityGroupName") = SecurityGroupListBox.SelectedItems(i).Text
 
             ' Don't want to do this process if site is external

@@ -118,9 +118,13 @@ Public Class AddADSecurityGroupTests
 
     <Fact>
     Public Sub GroupsThatHoldEachOtherAreImportedOnce()
-        Saved("ops a", CorpSid & "1202")
+        ' Saved together, each group follows the other in full.
+        browser.Open(Page)
+        browser.Search("ops")
+        browser.PostBack("__EVENTTARGET", "SaveButton", "SecurityGroupListBox", CorpSid & "1202", "SecurityGroupListBox", CorpSid & "1203")
 
         Assert.Equal({"corp\eeve", "corp\ffox"}, Members("Ops A"))
+        Assert.Equal({"corp\eeve", "corp\ffox"}, Members("Ops B"))
     End Sub
 
     <Fact>
