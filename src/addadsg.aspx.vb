@@ -198,6 +198,10 @@ Partial Class admin_securitygroups_addadsg
                 SecurityGroupListBox.Items.Add(item)
             Next
 
+            resultados.Dispose()
+            src.Dispose()
+            entry.Dispose()
+
             If blnRecordsFound = False Then
                 StatusLabel.Text = "Status: Security Group not found"
             Else
@@ -274,7 +278,8 @@ Partial Class admin_securitygroups_addadsg
         Dim group As GroupPrincipal = GroupPrincipal.FindByIdentity(ctx, ObjectSID)
 
         If (group IsNot Nothing) Then
-            For Each p As Principal In group.GetMembers
+            Dim members As PrincipalSearchResult(Of Principal) = group.GetMembers
+            For Each p As Principal In members
                 If p.StructuralObjectClass <> "group" Then
                     Dim adUser As UserPrincipal = UserPrincipal.FindByIdentity(p.Context, IdentityType.DistinguishedName, p.DistinguishedName)
                     If (adUser IsNot Nothing) Then
@@ -349,8 +354,11 @@ Partial Class admin_securitygroups_addadsg
                 End If
 
             Next
+            members.Dispose()
+            group.Dispose()
         End If
 
+        ctx.Dispose()
     End Sub
 
 
@@ -375,7 +383,8 @@ Partial Class admin_securitygroups_addadsg
         Dim group As GroupPrincipal = GroupPrincipal.FindByIdentity(ctx, ObjectSID)
 
         If (group IsNot Nothing) Then
-            For Each p As Principal In group.GetMembers
+            Dim members As PrincipalSearchResult(Of Principal) = group.GetMembers
+            For Each p As Principal In members
 
                 If p.StructuralObjectClass <> "group" Then
                     Dim adUser As UserPrincipal = UserPrincipal.FindByIdentity(p.Context, IdentityType.DistinguishedName, p.DistinguishedName)
@@ -479,9 +488,11 @@ Partial Class admin_securitygroups_addadsg
 
                 End If
             Next
-
+            members.Dispose()
+            group.Dispose()
         End If
 
+        ctx.Dispose()
         myDataTable.Dispose()
 
     End Sub

@@ -2,7 +2,8 @@
 ' controller answers under Windows: only the members that the pages call, handed over LDAP to the directory
 ' server (stubs/slapd.conf) through Novell.Directory.Ldap. Every domain name is reached at the server that
 ' the appSetting "DirectoryServer" (host:port) names, as DNS finds a domain controller. An account signs in
-' as sAMAccountName@domain, and the password is checked by the bind.
+' as sAMAccountName@domain, and the password is checked by the bind. Each search opens and closes its own
+' connection, so Dispose has nothing left to release.
 Namespace System.DirectoryServices
 
     Public Enum AuthenticationTypes
@@ -48,6 +49,7 @@ Namespace System.DirectoryServices
     End Module
 
     Public Class DirectoryEntry
+        Inherits ComponentModel.Component
         Friend ReadOnly Path As String
         Friend ReadOnly UserName As String
         Friend ReadOnly Password As String
@@ -111,6 +113,7 @@ Namespace System.DirectoryServices
     End Class
 
     Public Class DirectorySearcher
+        Inherits ComponentModel.Component
         Private ReadOnly searchRoot As DirectoryEntry
         Public Property PageSize As Integer
         Public Property SearchScope As SearchScope
@@ -135,6 +138,10 @@ Namespace System.DirectoryServices
 
     Public Class SearchResultCollection
         Inherits List(Of SearchResult)
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     ''' <summary>The entry found, read once: its properties are those of GetDirectoryEntry().</summary>
@@ -175,6 +182,7 @@ Namespace System.DirectoryServices.AccountManagement
     End Enum
 
     Public Class PrincipalContext
+        Implements IDisposable
         Friend ReadOnly Name As String
         Friend ReadOnly UserName As String
         Friend ReadOnly Password As String
@@ -188,9 +196,13 @@ Namespace System.DirectoryServices.AccountManagement
         Friend Function Find(ByVal base As String, ByVal scope As SearchScope, ByVal filter As String) As List(Of LdapEntry)
             Return Search(UserName, Password, base, scope, filter)
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class Principal
+        Implements IDisposable
         Private ReadOnly entry As LdapEntry
         Private ReadOnly underlying As DirectoryEntry
         Public ReadOnly Property Context As PrincipalContext
@@ -245,6 +257,9 @@ Namespace System.DirectoryServices.AccountManagement
         Public Function GetUnderlyingObject() As Object
             Return underlying
         End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class GroupPrincipal
@@ -265,8 +280,8 @@ Namespace System.DirectoryServices.AccountManagement
         End Function
 
         ''' <summary>The direct members, users and groups, read by the DNs in the group's member attribute.</summary>
-        Public Function GetMembers() As List(Of Principal)
-            Dim members As New List(Of Principal)
+        Public Function GetMembers() As PrincipalSearchResult(Of Principal)
+            Dim members As New PrincipalSearchResult(Of Principal)
             Dim memberDNs As PropertyValueCollection = CType(GetUnderlyingObject(), DirectoryEntry).Properties("member")
             For Each memberDN As String In memberDNs
                 Dim entry As LdapEntry = Context.Find(memberDN, SearchScope.Base, "(objectClass=*)")(0)
@@ -274,6 +289,14 @@ Namespace System.DirectoryServices.AccountManagement
             Next
             Return members
         End Function
+    End Class
+
+    Public Class PrincipalSearchResult(Of T)
+        Inherits List(Of T)
+        Implements IDisposable
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
     End Class
 
     Public Class UserPrincipal
