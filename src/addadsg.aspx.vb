@@ -149,11 +149,11 @@ Partial Class admin_securitygroups_addadsg
                 strLDAPObject = "/" & CStr(ADDomainLDAP.Text)
             End If
 
-            Dim ADDomainNetBIOS As String = ""
-            ADDomainNetBIOS = ADDomainComboBox.SelectedItem.Text
+            Dim ADDomainFQDN As String = ""
+            ADDomainFQDN = ADDomainComboBox.SelectedItem.Text
 
             Dim entry As New DirectoryEntry
-            entry = New DirectoryEntry("LDAP://" & ADDomainNetBIOS & strLDAPObject, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString(), AuthenticationTypes.Secure)
+            entry = New DirectoryEntry("LDAP://" & ADDomainFQDN & strLDAPObject, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString(), AuthenticationTypes.Secure)
 
             Dim src As New DirectorySearcher(entry)
             ' A non-zero PageSize turns on paged results. Groups beyond the server's per-page
@@ -395,11 +395,11 @@ Partial Class admin_securitygroups_addadsg
                         Dim strSurname As String = adUser.Surname
                         Dim strEmailAddress As String = adUser.EmailAddress
 
-                        Dim strDomainNetBiosName As String = ""
-                        strDomainNetBiosName = Passwordstate.ActiveDirectory.GetUsersDomainNetBIOSFromDistinguishedName(myDataTable, adUser.SamAccountName, p.DistinguishedName.ToString, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString())
+                        Dim strUserID As String = ""
+                        strUserID = Passwordstate.ActiveDirectory.GetUsersDomainNetBIOSFromDistinguishedName(myDataTable, adUser.SamAccountName, p.DistinguishedName.ToString, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString())
 
-                        If strDomainNetBiosName = "" Then
-                            strDomainNetBiosName = LCase(GetUsersNetBIOSDomain(FQDN) & "\" & adUser.SamAccountName)
+                        If strUserID = "" Then
+                            strUserID = LCase(GetUsersNetBIOSDomain(FQDN) & "\" & adUser.SamAccountName)
                         End If
 
                         Dim strDepartment As String = ""
@@ -424,10 +424,10 @@ Partial Class admin_securitygroups_addadsg
                             blnEnabled = False
                         End If
 
-                        If strDomainNetBiosName <> "" Then
-                            If QueryIfUserExists(strDomainNetBiosName) Then
+                        If strUserID <> "" Then
+                            If QueryIfUserExists(strUserID) Then
                                 ' Just Add the exsting User to the Security Group
-                                SecurityGroup.AddUserToSecurityGroup(intSecurityGroupID, CStr(Session("SecurityGroupName")), strDisplayName, strDomainNetBiosName)
+                                SecurityGroup.AddUserToSecurityGroup(intSecurityGroupID, CStr(Session("SecurityGroupName")), strDisplayName, strUserID)
                             Else
                                 If Session("ADSyncAutoAddUsers") = "True" Then
                                     If blnEnabled = True Then
@@ -442,28 +442,28 @@ Partial Class admin_securitygroups_addadsg
                                         ' and the next makes 51 and is skipped. The row added
                                         ' below must keep the column order of
                                         ' QueryUsersForExporting.
-                                        Passwordstate.User.AddNewUserViaManualADSync(strDomainNetBiosName, strFirstName, strSurname, strEmailAddress, blnEnabled, strDepartment, strOffice, SiteID)
+                                        Passwordstate.User.AddNewUserViaManualADSync(strUserID, strFirstName, strSurname, strEmailAddress, blnEnabled, strDepartment, strOffice, SiteID)
 
                                         ' Need to add newly created user account to the userAccounts datatable - so subsequent account lookups will find it
-                                        userAccounts.Rows.Add(strDomainNetBiosName, strFirstName, strSurname, strEmailAddress, Common.GetCurrentDateTime(), Common.GetCurrentDateTime(), blnEnabled, Nothing, Nothing)
+                                        userAccounts.Rows.Add(strUserID, strFirstName, strSurname, strEmailAddress, Common.GetCurrentDateTime(), Common.GetCurrentDateTime(), blnEnabled, Nothing, Nothing)
                                         ' Marks the new row as unchanged. QueryIfUserExists reads
                                         ' the table directly, so later members and nested groups
                                         ' see this user.
                                         userAccounts.AcceptChanges()
 
                                         ' Update Security Group
-                                        SecurityGroup.AddUserToSecurityGroup(intSecurityGroupID, CStr(Session("SecurityGroupName")), strDisplayName, strDomainNetBiosName)
+                                        SecurityGroup.AddUserToSecurityGroup(intSecurityGroupID, CStr(Session("SecurityGroupName")), strDisplayName, strUserID)
 
                                         ' Add if necessary
                                         If Current.Session("AddPrivatePasswordList") = True Then
                                             ' True creates the private list and False the shared
                                             ' one, matching the session flag checked above.
-                                            PasswordList.AddPasswordListNewUser(True, strFirstName, strSurname, LCase(strDomainNetBiosName))
+                                            PasswordList.AddPasswordListNewUser(True, strFirstName, strSurname, LCase(strUserID))
                                         End If
 
                                         ' Add if necessary
                                         If Current.Session("AddSharedPasswordList") = True Then
-                                            PasswordList.AddPasswordListNewUser(False, strFirstName, strSurname, LCase(strDomainNetBiosName))
+                                            PasswordList.AddPasswordListNewUser(False, strFirstName, strSurname, LCase(strUserID))
                                         End If
                                     End If
                                 End If
@@ -578,10 +578,10 @@ Partial Class admin_securitygroups_addadsg
         ' SiteID "0" marks the internal site. Licence counting and licence limits apply only
         ' there.
         Dim strSiteID As String = CStr(ADDomainComboBox.SelectedItem.Attributes("SiteID").ToString())
-        Dim blnInsufficientLicenses As Boolean = False
+        Dim blnSufficientLicenses As Boolean = False
 
         For i As Integer = 0 To SecurityGroupListBox.SelectedItems.Count - 1
-            blnInsufficientLicenses = False
+            blnSufficientLicenses = False
 
             ' Check to see if Security Group already exists, if it does, skip importing it.
             If SecurityGroup.QueryIfSecurityGroupExists(SecurityGroupListBox.SelectedItems(i).Text, ADDomainComboBox.SelectedValue) Then
@@ -602,10 +602,10 @@ Partial Class admin_securitygroups_addadsg
                 CountNumberOfRequiredLicenses(Session("SecurityGroupName"), ADDomainComboBox.SelectedValue, ADDomainComboBox.SelectedItem.Text, SecurityGroupListBox.SelectedItems(i).Value)
 
                 ' Check to see if we have enough licenses to import Users into the Security Group
-                blnInsufficientLicenses = License.CheckLicenseCountForCSVImport(Session("TotalNumberOfAccountsToAdd"))
+                blnSufficientLicenses = License.CheckLicenseCountForCSVImport(Session("TotalNumberOfAccountsToAdd"))
             Else
                 ' site is a remote site, so no need to test if we have enough licenses or not.
-                blnInsufficientLicenses = True
+                blnSufficientLicenses = True
             End If
 
             Dim tmpDescription As String = ""
@@ -631,7 +631,7 @@ Partial Class admin_securitygroups_addadsg
             Current.Session.Timeout = CInt(Current.Session("InactivityTimeout"))
 
             ' Display javascript message to inform users that we did not have enough license
-            If blnInsufficientLicenses = False Then
+            If blnSufficientLicenses = False Then
                 Dim strScriptOutput As String = "insufficientLicenses('" & Session("SecurityGroupName") & "');"
                 ' The type and key are the same on every pass, and ScriptManager registers one
                 ' script per type and key. As a result, at most one message is emitted per save.
