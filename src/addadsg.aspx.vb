@@ -72,8 +72,7 @@ Partial Class admin_securitygroups_addadsg
     ''' place.
     ''' </summary>
     Sub QueryPrivilegedAccountCredentials(ByVal PrivilegedAccountID As String)
-        Dim PrivilegedAccounts As New DataTable
-        PrivilegedAccounts = PrivilegedAccount.QueryPrivilegedAccount(PrivilegedAccountID, "", True)
+        Dim PrivilegedAccounts As DataTable = PrivilegedAccount.QueryPrivilegedAccount(PrivilegedAccountID, "", True)
 
         For Each myRow As DataRow In PrivilegedAccounts.Rows
             Session("PrivilegedAccountUserName") = myRow("UserName").ToString()
@@ -88,16 +87,12 @@ Partial Class admin_securitygroups_addadsg
     ''' marked default, the last one sets the credentials and the LDAP text.
     ''' </summary>
     Sub QueryADDomains()
-        Dim strADDomainNetBIOSFilter As String = ""
         Dim strDefaultNetBIOSDomain As String = ""
         Dim intCount As Integer = 0
-        Dim myDataTable As New DataTable
-
-        Dim strSelect As String = ""
-        myDataTable = Passwordstate.ActiveDirectory.QueryADDomains("", "", "True")
+        Dim myDataTable As DataTable = Passwordstate.ActiveDirectory.QueryADDomains("", "", "True")
 
         If myDataTable.Rows.Count = 0 Then
-            Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod.Name.ToString
+            Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod.Name
             ' With False the response is not ended, so the lines below still run on the empty
             ' table.
             Response.Redirect("/error/noaddomainfound.aspx", False)
@@ -139,21 +134,17 @@ Partial Class admin_securitygroups_addadsg
         End If
 
         Try
-            ' Need to set this to make the search complete, as sometimes it can take up to 3 minutes for the timeout to be reached.
-            Dim intStatus As Integer = 0
             Dim blnRecordsFound As Boolean = False
 
             ' If the ADDomainLDAP has a value in it, add it to the DirectoryEntry
             Dim strLDAPObject As String = ""
             If ADDomainLDAP.Text <> "" Then
-                strLDAPObject = "/" & CStr(ADDomainLDAP.Text)
+                strLDAPObject = "/" & ADDomainLDAP.Text
             End If
 
-            Dim ADDomainFQDN As String = ""
-            ADDomainFQDN = ADDomainComboBox.SelectedItem.Text
+            Dim ADDomainFQDN As String = ADDomainComboBox.SelectedItem.Text
 
-            Dim entry As New DirectoryEntry
-            entry = New DirectoryEntry("LDAP://" & ADDomainFQDN & strLDAPObject, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString(), AuthenticationTypes.Secure)
+            Dim entry As New DirectoryEntry("LDAP://" & ADDomainFQDN & strLDAPObject, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString(), AuthenticationTypes.Secure)
 
             Dim src As New DirectorySearcher(entry)
             ' A non-zero PageSize turns on paged results. Groups beyond the server's per-page
@@ -161,6 +152,7 @@ Partial Class admin_securitygroups_addadsg
             src.PageSize = 1000
             src.SearchScope = SearchScope.Subtree
 
+            ' Need to set this to make the search complete, as sometimes it can take up to 3 minutes for the timeout to be reached.
             Dim tspan As TimeSpan = src.ServerTimeLimit  'Returns the SearchServerTimeLimit TimeSpan
             src.ServerTimeLimit = tspan
 
@@ -376,8 +368,7 @@ Partial Class admin_securitygroups_addadsg
             intNumberOfLicensedUserAccounts = 0
         End If
 
-        Dim myDataTable As New DataTable
-        myDataTable = Passwordstate.ActiveDirectory.QueryAllDomainsSortedByFQDNLength()
+        Dim myDataTable As DataTable = Passwordstate.ActiveDirectory.QueryAllDomainsSortedByFQDNLength()
 
         Dim ctx As PrincipalContext = New PrincipalContext(ContextType.Domain, FQDN, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString())
         Dim group As GroupPrincipal = GroupPrincipal.FindByIdentity(ctx, ObjectSID)
@@ -395,8 +386,7 @@ Partial Class admin_securitygroups_addadsg
                         Dim strSurname As String = adUser.Surname
                         Dim strEmailAddress As String = adUser.EmailAddress
 
-                        Dim strUserID As String = ""
-                        strUserID = Passwordstate.ActiveDirectory.GetUsersDomainNetBIOSFromDistinguishedName(myDataTable, adUser.SamAccountName, p.DistinguishedName.ToString, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString())
+                        Dim strUserID As String = Passwordstate.ActiveDirectory.GetUsersDomainNetBIOSFromDistinguishedName(myDataTable, adUser.SamAccountName, p.DistinguishedName, Session("PrivilegedAccountUserName").ToString(), Session("PrivilegedAccountPassword").ToString())
 
                         If strUserID = "" Then
                             strUserID = LCase(GetUsersNetBIOSDomain(FQDN) & "\" & adUser.SamAccountName)
@@ -558,9 +548,7 @@ Partial Class admin_securitygroups_addadsg
 
 
     Function QueryNewADSecurityGroupID(ByVal strSecurityGroupName As String, ByVal strADDomainNetBIOS As String) As Integer
-        Dim intSecurityGroupID As Integer = 0
-        intSecurityGroupID = SecurityGroup.QueryNewADSecurityGroupID(strSecurityGroupName, strADDomainNetBIOS)
-        Return intSecurityGroupID
+        Return SecurityGroup.QueryNewADSecurityGroupID(strSecurityGroupName, strADDomainNetBIOS)
     End Function
 
 
@@ -577,7 +565,7 @@ Partial Class admin_securitygroups_addadsg
     Sub SaveSecurityGroup(ByVal Button As String)
         ' SiteID "0" marks the internal site. Licence counting and licence limits apply only
         ' there.
-        Dim strSiteID As String = CStr(ADDomainComboBox.SelectedItem.Attributes("SiteID").ToString())
+        Dim strSiteID As String = ADDomainComboBox.SelectedItem.Attributes("SiteID")
         Dim blnSufficientLicenses As Boolean = False
 
         For i As Integer = 0 To SecurityGroupListBox.SelectedItems.Count - 1
@@ -610,7 +598,7 @@ Partial Class admin_securitygroups_addadsg
 
             Dim tmpDescription As String = ""
             If Description.Text = "" Then
-                tmpDescription = CStr(SecurityGroupListBox.SelectedItems(i).Attributes("Description").ToString())
+                tmpDescription = SecurityGroupListBox.SelectedItems(i).Attributes("Description")
             Else
                 tmpDescription = Description.Text
             End If
@@ -635,7 +623,7 @@ Partial Class admin_securitygroups_addadsg
                 Dim strScriptOutput As String = "insufficientLicenses('" & Session("SecurityGroupName") & "');"
                 ' The type and key are the same on every pass, and ScriptManager registers one
                 ' script per type and key. As a result, at most one message is emitted per save.
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RunJavascript", strScriptOutput.ToString, True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RunJavascript", strScriptOutput, True)
             End If
 
         Next

@@ -55,9 +55,6 @@ Namespace System.DirectoryServices
         Friend ReadOnly Password As String
         Public ReadOnly Property Properties As PropertyCollection
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(ByVal path As String, ByVal username As String, ByVal password As String, ByVal authenticationType As AuthenticationTypes)
             Me.Path = path
             Me.UserName = username
