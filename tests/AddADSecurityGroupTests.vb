@@ -1,6 +1,6 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-''' <summary>The jobs of admin/securitygroups/addadsg.aspx, through the started site, each on a new database.</summary>
+''' <summary>What an administrator does on admin/securitygroups/addadsg.aspx, through the started site, each on a new database.</summary>
 Public Class AddADSecurityGroupTests
     Private Const Page As String = "/admin/securitygroups/addadsg.aspx"
     Private Const CorpSid As String = "S-1-5-21-1000-2000-3000-"
